@@ -802,10 +802,13 @@ Partial Public MustInherit Class cWriteStream
             Write(inTag & CONST_EXISTS_TAG, inValue IsNot Nothing)
         End If
         ' The class-type tag goes out ahead of the body, so a reader has it before any member
-        ' values. It is written under the same tag as the exists flag and the body.
-        Write(inTag, inValue.ClassTypeTag)
+        ' values. It is written under the same tag as the exists flag and the body. Without
+        ' flags, a Nothing object is told by a class-type tag of -1.
         If inValue IsNot Nothing Then
+            Write(inTag, inValue.ClassTypeTag)
             inValue.Serialize(Me)
+        ElseIf Not SerializeNullFlags Then
+            Write(inTag, -1)
         End If
         WriteEnd(inTag)
     End Sub

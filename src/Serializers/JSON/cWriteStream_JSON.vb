@@ -102,7 +102,7 @@ Namespace Serializers.JSON
 
       End If
 
-      Me.m_StringWriter = New StringWriter
+      Me.m_StringWriter = New StringWriter(Me.m_StringBuilder)
 
       If Me.m_StringWriter Is Nothing Then
 

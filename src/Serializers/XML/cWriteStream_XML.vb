@@ -77,7 +77,7 @@ Namespace Serializers.XML
 
       End If
 
-      Me.m_StringWriter = New StringWriter
+      Me.m_StringWriter = New StringWriter(Me.m_StringBuilder)
 
       If Me.m_StringWriter Is Nothing Then
 
@@ -96,6 +96,9 @@ Namespace Serializers.XML
 
         'indent lines to show hierarchie
         CType(Me.m_Writer, XmlTextWriter).Formatting = Formatting.Indented
+
+        ' Opens the same wrapper element as Open, which Close ends.
+        Me.WriteStart(Me.CONST_BASE_NODE)
 
         Return True
 
@@ -200,7 +203,7 @@ Namespace Serializers.XML
 
     Protected Overrides Sub WriteValue(ByVal inTag As String, ByVal inValue As Int64)
 
-      Me.m_Writer.WriteElementString(inTag, inValue.ToString("G17"))
+      Me.m_Writer.WriteElementString(inTag, inValue.ToString)
 
     End Sub
 
