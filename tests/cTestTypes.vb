@@ -1,8 +1,11 @@
 ''' <summary>
-''' Writes through the factory's file writer of a format, then reads the file back through its reader.
+''' What the tests share: the round trip through a file, a second unit set and the object types.
 ''' </summary>
 Public Module mStreams
 
+  ''' <summary>
+  ''' Writes through the factory's file writer of a format, then reads the file back through its reader.
+  ''' </summary>
   Public Sub RoundTrip(ByVal inType As eSerializerType, _
                        ByVal inWrite As Action(Of cWriteStream), _
                        ByVal inRead As Action(Of cReadStream), _
