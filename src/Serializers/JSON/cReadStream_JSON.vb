@@ -62,6 +62,9 @@ Namespace Serializers.JSON
 
       End If
 
+      ' A string that looks like a date stays the string that was written.
+      Me.m_Reader.DateParseHandling = DateParseHandling.None
+
       'start the json format
       Me.m_Reader.Read()
 

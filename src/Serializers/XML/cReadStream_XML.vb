@@ -100,10 +100,13 @@ Namespace Serializers.XML
 
     Protected Overrides Sub ReadValue(ByVal inTag As String, ByRef outValue As String)
 
+      ' An empty element such as <Empty /> has no end tag. Any other holds text or whitespace,
+      ' all of which is the value, up to its end tag.
+      Me.m_Reader.MoveToContent()
+      Dim isEmpty As Boolean = Me.m_Reader.IsEmptyElement
       Me.ReadStart(inTag)
 
-      ' If the element has no text node, the value becomes an empty string.
-      If Me.m_Reader.NodeType = XmlNodeType.Text Then
+      If Not isEmpty Then
 
         outValue = Me.m_Reader.ReadContentAsString
         Me.ReadEnd(inTag)

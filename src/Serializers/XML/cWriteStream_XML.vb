@@ -161,7 +161,7 @@ Namespace Serializers.XML
 
     Protected Overrides Sub WriteValue(ByVal inTag As String, ByVal inValue As Int16)
 
-      Me.m_Writer.WriteElementString(inTag, inValue.ToString)
+      Me.m_Writer.WriteElementString(inTag, XmlConvert.ToString(inValue))
 
     End Sub
 
@@ -175,13 +175,13 @@ Namespace Serializers.XML
 
       End If
 
-      Me.m_Writer.WriteElementString(inTag, tmp.ToString("G17"))
+      Me.m_Writer.WriteElementString(inTag, tmp.ToString("G17", Globalization.CultureInfo.InvariantCulture))
 
     End Sub
 
     Protected Overrides Sub WriteValue(ByVal inTag As String, ByVal inValue As Int32)
 
-      Me.m_Writer.WriteElementString(inTag, inValue.ToString)
+      Me.m_Writer.WriteElementString(inTag, XmlConvert.ToString(inValue))
 
     End Sub
 
@@ -196,14 +196,14 @@ Namespace Serializers.XML
       End If
 
       ' G17 writes 17 significant digits, enough to pick out the exact Double; for example 0.1 is
-      ' written as 0.10000000000000001.
-      Me.m_Writer.WriteElementString(inTag, tmp.ToString("G17"))
+      ' written as 0.10000000000000001. The invariant culture gives the period that XmlConvert reads.
+      Me.m_Writer.WriteElementString(inTag, tmp.ToString("G17", Globalization.CultureInfo.InvariantCulture))
 
     End Sub
 
     Protected Overrides Sub WriteValue(ByVal inTag As String, ByVal inValue As Int64)
 
-      Me.m_Writer.WriteElementString(inTag, inValue.ToString)
+      Me.m_Writer.WriteElementString(inTag, XmlConvert.ToString(inValue))
 
     End Sub
 
