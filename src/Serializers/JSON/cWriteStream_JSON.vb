@@ -159,7 +159,7 @@ Namespace Serializers.JSON
 
         Me.m_StringWriter.Close()
         Me.m_StringWriter.Dispose()
-        Me.m_StreamWriter = Nothing
+        Me.m_StringWriter = Nothing
 
       End If
 

@@ -53,16 +53,20 @@ Namespace Serializers.XML
     Public Overrides Sub Close()
 
       ' Takes the base element's end tag, so every element inside it must already have been read,
-      ' or ReadEndElement throws an XmlException.
-      Me.ReadEnd(Me.CONST_BASE_NODE)
+      ' or ReadEndElement throws an XmlException; the file is closed either way.
+      Try
+        Me.ReadEnd(Me.CONST_BASE_NODE)
+      Finally
 
-      If Not Me.m_Reader Is Nothing Then
+        If Not Me.m_Reader Is Nothing Then
 
-        Me.m_Reader.Close()
-        Me.m_Reader.Dispose()
-        Me.m_Reader = Nothing
+          Me.m_Reader.Close()
+          Me.m_Reader.Dispose()
+          Me.m_Reader = Nothing
 
-      End If
+        End If
+
+      End Try
 
     End Sub
 
