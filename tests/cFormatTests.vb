@@ -9,7 +9,8 @@ Public Class cFormatTests
   <InlineData(eSerializerType.XML)>
   <InlineData(eSerializerType.ZippedBinary)>
   Public Sub ValuesRoundTrip(ByVal inType As eSerializerType)
-    Dim flag As Boolean, letter As Char, name As String = Nothing, empty As String = Nothing, blank As String = Nothing, stamp As String = Nothing
+    Dim flag As Boolean, letter As Char, name As String = Nothing, empty As String = Nothing
+    Dim blank As String = Nothing, stamp As String = Nothing
     Dim shortValue As Int16, intValue As Int32, longValue As Int64, singleValue As Single, doubleValue As Double
     Dim some As Int32?, none As Int32? = 5
     Dim ticks As List(Of Int64) = Nothing, values As Double() = Nothing, names As Dictionary(Of Integer, String) = Nothing

@@ -196,7 +196,8 @@ Namespace Serializers.XML
       End If
 
       ' G17 writes 17 significant digits, enough to pick out the exact Double; for example 0.1 is
-      ' written as 0.10000000000000001. The invariant culture gives the period that XmlConvert reads.
+      ' written as 0.10000000000000001. The invariant culture gives the period that XmlConvert
+      ' reads.
       Me.m_Writer.WriteElementString(inTag, tmp.ToString("G17", Globalization.CultureInfo.InvariantCulture))
 
     End Sub
