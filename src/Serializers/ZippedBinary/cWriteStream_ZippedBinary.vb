@@ -12,7 +12,7 @@ Namespace Serializers.ZippedBinary
     ''' <summary>
     ''' Compresses everything m_Writer writes before it reaches m_FileStream.
     ''' </summary>
-    Private m_DecompressionStream As GZipStream
+    Private m_CompressionStream As GZipStream
 
 #Region "constructors"
     Private Sub New()
@@ -50,8 +50,8 @@ Namespace Serializers.ZippedBinary
 
       End If
 
-      Me.m_DecompressionStream = New GZipStream(Me.m_FileStream, CompressionMode.Compress)
-      If Me.m_DecompressionStream Is Nothing Then
+      Me.m_CompressionStream = New GZipStream(Me.m_FileStream, CompressionMode.Compress)
+      If Me.m_CompressionStream Is Nothing Then
 
         Return False
 
@@ -59,7 +59,7 @@ Namespace Serializers.ZippedBinary
 
       ' Values must go through m_Writer. The inherited Write(String) writes to m_FileStream, which
       ' bypasses compression.
-      Me.m_Writer = New BinaryWriter(Me.m_DecompressionStream)
+      Me.m_Writer = New BinaryWriter(Me.m_CompressionStream)
       If Me.m_Writer Is Nothing Then
 
         Return False
@@ -86,11 +86,11 @@ Namespace Serializers.ZippedBinary
 
       End If
 
-      If Not Me.m_DecompressionStream Is Nothing Then
+      If Not Me.m_CompressionStream Is Nothing Then
 
-        Me.m_DecompressionStream.Close()
-        Me.m_DecompressionStream.Dispose()
-        Me.m_DecompressionStream = Nothing
+        Me.m_CompressionStream.Close()
+        Me.m_CompressionStream.Dispose()
+        Me.m_CompressionStream = Nothing
 
       End If
 
