@@ -91,7 +91,7 @@ Partial Public MustInherit Class cWriteStream
             Write(inTag, CONST_SOMETHING_STRING)
             Write(inTag, inValue.Value)
         Else
-            Write(inTag, "~")
+            Write(inTag, CONST_NOTHING_STRING)
         End If
     End Sub
 
@@ -157,7 +157,7 @@ Partial Public MustInherit Class cWriteStream
             Write(inTag, CONST_SOMETHING_STRING)
             Write(inTag, inValue.Value)
         Else
-            Write(inTag, "~")
+            Write(inTag, CONST_NOTHING_STRING)
         End If
     End Sub
 
@@ -284,7 +284,7 @@ Partial Public MustInherit Class cWriteStream
             Write(inTag, CONST_SOMETHING_STRING)
             Write(inTag, inValue.Value)
         Else
-            Write(inTag, "~")
+            Write(inTag, CONST_NOTHING_STRING)
         End If
     End Sub
 
@@ -350,7 +350,7 @@ Partial Public MustInherit Class cWriteStream
             ' The unit type passes through to the value only. The marker string carries no unit.
             Write(inTag, inValue.Value, inUnitType)
         Else
-            Write(inTag, "~")
+            Write(inTag, CONST_NOTHING_STRING)
         End If
     End Sub
 
@@ -413,7 +413,7 @@ Partial Public MustInherit Class cWriteStream
             Write(inTag, CONST_SOMETHING_STRING)
             Write(inTag, inValue.Value)
         Else
-            Write(inTag, "~")
+            Write(inTag, CONST_NOTHING_STRING)
         End If
     End Sub
 
@@ -519,7 +519,7 @@ Partial Public MustInherit Class cWriteStream
             Write(inTag, CONST_SOMETHING_STRING)
             Write(inTag, inValue.Value, inUnitType)
         Else
-            Write(inTag, "~")
+            Write(inTag, CONST_NOTHING_STRING)
         End If
     End Sub
 
@@ -610,7 +610,7 @@ Partial Public MustInherit Class cWriteStream
             Write(inTag, CONST_SOMETHING_STRING)
             Write(inTag, inValue.Value)
         Else
-            Write(inTag, "~")
+            Write(inTag, CONST_NOTHING_STRING)
         End If
     End Sub
 
