@@ -1594,13 +1594,13 @@ Public MustInherit Class cReadStream : Inherits cStream_Base
             outValue = Nothing
         Else
             ' A stored id of -1 also means no object; both routes give Nothing.
-            Dim ConId As Int32 = -1
-            Read(inTag, ConId)
-            If ConId <> -1 Then
+            Dim classTypeTag As Int32 = -1
+            Read(inTag, classTypeTag)
+            If classTypeTag <> -1 Then
                 Dim typ As Type = Nothing
                 ' inObjFact maps the id to a concrete Type. A False return yields Nothing, and
                 ' Deserialize is not called.
-                If inObjFact(ConId, typ) Then
+                If inObjFact(classTypeTag, typ) Then
                     ' Activator.CreateInstance needs a public parameterless constructor on
                     ' typ. DirectCast throws InvalidCastException when typ is not a T.
                     outValue = DirectCast(Activator.CreateInstance(typ), T)
