@@ -70,15 +70,15 @@ Namespace Serializers.XML
 
     End Sub
 
-    Protected Overrides Sub ReadStart(ByVal inValue As String)
+    Protected Overrides Sub ReadStart(ByVal inTag As String)
 
-      ' inValue is ignored and the element name is not checked, so reads must follow the order of
+      ' inTag is ignored and the element name is not checked, so reads must follow the order of
       ' the writes.
       Me.m_Reader.ReadStartElement()
 
     End Sub
 
-    Protected Overrides Sub ReadEnd(ByVal inValue As String)
+    Protected Overrides Sub ReadEnd(ByVal inTag As String)
 
       Me.m_Reader.ReadEndElement()
 
