@@ -107,10 +107,10 @@ Namespace Serializers.Binary
 
       ' Reads from m_FileStream directly, not through m_Reader, and no length prefix is read
       ' first.
-      Dim val As Integer = Me.m_FileStream.Read(bytes, 0, inNumBytes)
+      Dim bytesRead As Integer = Me.m_FileStream.Read(bytes, 0, inNumBytes)
 
       ' A short read near the end of the file gives an empty string rather than partial text.
-      If val = inNumBytes Then
+      If bytesRead = inNumBytes Then
 
         outValue = Me.ByteArraytoStr(bytes)
 
