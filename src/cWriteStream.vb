@@ -7,7 +7,8 @@ Partial Public MustInherit Class cWriteStream
     Inherits cStream_Base
 
     ''' <summary>
-    ''' This defaults to False and is not read by the shown code.
+    ''' Set from a writer's inConvertUnits. When True, the writers convert Single and Double values
+    ''' with m_UnitController before they store them.
     ''' </summary>
     Protected m_ConvertToDisplayUnits As Boolean = False
     Protected m_UnitController As cUnitsController
